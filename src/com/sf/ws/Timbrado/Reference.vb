@@ -445,4 +445,316 @@ Namespace com.sf.ws.Timbrado
         End Sub
     End Class
     
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="cancelarPorNotaCredito", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class cancelarPorNotaCreditoRequest
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public usuario As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=1),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public password As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=2),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public uuid As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=3),  _
+         System.Xml.Serialization.XmlElementAttribute(DataType:="base64Binary", IsNullable:=true)>  _
+        Public derCertCSD() As Byte
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=4),  _
+         System.Xml.Serialization.XmlElementAttribute(DataType:="base64Binary", IsNullable:=true)>  _
+        Public derKeyCSD() As Byte
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=5),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public contrasenaCSD As String
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="cancelarPorNotaCreditoResponse", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class cancelarPorNotaCreditoResponse
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public [return] As CFDIResultadoCertificacion
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="cancelarViaCSDAlmacenado", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class cancelarViaCSDAlmacenadoRequest
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public usuario As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=1),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public password As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=2),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public rfcEmisor As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=3),  _
+         System.Xml.Serialization.XmlElementAttribute("uuids", IsNullable:=true)>  _
+        Public uuids() As String
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="cancelarViaCSDAlmacenadoResponse", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class cancelarViaCSDAlmacenadoResponse
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public [return] As CFDICancelacion
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="cancelar", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class cancelarRequest
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public usuario As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=1),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public password As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=2),  _
+         System.Xml.Serialization.XmlElementAttribute("uuids", IsNullable:=true)>  _
+        Public uuids() As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=3),  _
+         System.Xml.Serialization.XmlElementAttribute(DataType:="base64Binary", IsNullable:=true)>  _
+        Public derCertCSD() As Byte
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=4),  _
+         System.Xml.Serialization.XmlElementAttribute(DataType:="base64Binary", IsNullable:=true)>  _
+        Public derKeyCSD() As Byte
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=5),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public contrasenaCSD As String
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="cancelarResponse", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class cancelarResponse
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public [return] As CFDICancelacion
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="enviarSolicitudCancelacion", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class enviarSolicitudCancelacionRequest
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public usuario As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=1),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public password As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=2),  _
+         System.Xml.Serialization.XmlElementAttribute(DataType:="base64Binary", IsNullable:=true)>  _
+        Public solicitudCancelacion() As Byte
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="enviarSolicitudCancelacionResponse", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class enviarSolicitudCancelacionResponse
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public [return] As CFDICancelacion
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="timbrarBase64", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class timbrarBase64Request
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public usuario As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=1),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public password As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=2),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public cfdiBase64 As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=3)>  _
+        Public zip As Boolean
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="timbrarBase64Response", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class timbrarBase64Response
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public [return] As CFDICertificacion
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="timbrar", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class timbrarRequest
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public usuario As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=1),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public password As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=2),  _
+         System.Xml.Serialization.XmlElementAttribute(DataType:="base64Binary", IsNullable:=true)>  _
+        Public cfdi() As Byte
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=3)>  _
+        Public zip As Boolean
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="timbrarResponse", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class timbrarResponse
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public [return] As CFDICertificacion
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="cancelarBase64", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class cancelarBase64Request
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public usuario As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=1),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public password As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=2),  _
+         System.Xml.Serialization.XmlElementAttribute("uuids", IsNullable:=true)>  _
+        Public uuids() As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=3),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public derCertCSDBase64 As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=4),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public derKeyCSDBase64 As String
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=5),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public contrasenaCSD As String
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+     System.ServiceModel.MessageContractAttribute(WrapperName:="cancelarBase64Response", WrapperNamespace:="http://timbrado.ws.cfdi.solucionfactible.com", IsWrapped:=true)>  _
+    Partial Public Class cancelarBase64Response
+        
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://timbrado.ws.cfdi.solucionfactible.com", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)>  _
+        Public [return] As CFDICancelacion
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+    End Class
+    
 End Namespace

@@ -64,7 +64,7 @@ Namespace com.sf.ws.Timbrado
             Dim retVal As cancelarPorNotaCreditoResponse = CType(Me,TimbradoPortType).cancelarPorNotaCredito(inValue)
             ' The brackets escape the keyword Return so it can be used as a member name. The
             ' result is whatever the service returned, passed on without any check.
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <EditorBrowsableAttribute(EditorBrowsableState.Advanced)>  _
@@ -82,7 +82,7 @@ Namespace com.sf.ws.Timbrado
             inValue.rfcEmisor = rfcEmisor
             inValue.uuids = uuids
             Dim retVal As cancelarViaCSDAlmacenadoResponse = CType(Me,TimbradoPortType).cancelarViaCSDAlmacenado(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <EditorBrowsableAttribute(EditorBrowsableState.Advanced)>  _
@@ -99,7 +99,7 @@ Namespace com.sf.ws.Timbrado
             inValue.derKeyCSD = derKeyCSD
             inValue.contrasenaCSD = contrasenaCSD
             Dim retVal As cancelarResponse = CType(Me,TimbradoPortType).cancelar(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <EditorBrowsableAttribute(EditorBrowsableState.Advanced)>  _
@@ -116,7 +116,7 @@ Namespace com.sf.ws.Timbrado
             inValue.password = password
             inValue.solicitudCancelacion = solicitudCancelacion
             Dim retVal As enviarSolicitudCancelacionResponse = CType(Me,TimbradoPortType).enviarSolicitudCancelacion(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <EditorBrowsableAttribute(EditorBrowsableState.Advanced)>  _
@@ -135,7 +135,7 @@ Namespace com.sf.ws.Timbrado
             inValue.cfdiBase64 = cfdiBase64
             inValue.zip = zip
             Dim retVal As timbrarBase64Response = CType(Me,TimbradoPortType).timbrarBase64(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <EditorBrowsableAttribute(EditorBrowsableState.Advanced)>  _
@@ -150,7 +150,7 @@ Namespace com.sf.ws.Timbrado
             inValue.cfdi = cfdi
             inValue.zip = zip
             Dim retVal As timbrarResponse = CType(Me,TimbradoPortType).timbrar(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
         
         <EditorBrowsableAttribute(EditorBrowsableState.Advanced)>  _
@@ -171,7 +171,7 @@ Namespace com.sf.ws.Timbrado
             inValue.derKeyCSDBase64 = derKeyCSDBase64
             inValue.contrasenaCSD = contrasenaCSD
             Dim retVal As cancelarBase64Response = CType(Me,TimbradoPortType).cancelarBase64(inValue)
-            Return retVal.@return
+            Return retVal.[return]
         End Function
     End Class
 End Namespace
