@@ -38,7 +38,8 @@ Partial Public Class Facturacion
                         PreparaStr("") & "," & PreparaStr("") & "," & PreparaStr("") & "," & PreparaStr("") & "," & PreparaStr("") & "," & PreparaStr("") & "," &
                         PreparaStr(0) & "," & PreparaStr(0) & "," & PreparaStr(strFechaG) & "," & PreparaStr("Z") & "," &
                         PreparaStr(mCveRfc) & "," & PreparaStr("0") & "," & PreparaStr("") & "," & PreparaStr("") & "," & PreparaStr("") & "," & PreparaStr("") & "," &
-                        PreparaStr("") & "," & PreparaStr("") & "," & PreparaStr(0) & "," & PreparaStr(1) & "," & PreparaStr("") & "," & PreparaStr("") & "," & PreparaStr("") & "," & PreparaStr("2") & "," & PreparaStr("0") & ")"
+                        PreparaStr("") & "," & PreparaStr("") & "," & PreparaStr(0) & "," & PreparaStr(1) & "," & PreparaStr("") & "," & PreparaStr("") & "," & PreparaStr("") & "," & PreparaStr("2") & "," & PreparaStr("0") & "," &
+                        PreparaStr("") & "," & PreparaStr(0) & "," & PreparaStr("0") & ")"
 
         dapFacturas.InsertCommand = New SqlCommand(strFacturas, cnnBDRFC)
 

@@ -195,7 +195,7 @@ Partial Public Class Facturacion
 
     Private Sub Borrar_jpg()
         Try
-            Kill(mPathDocs & "\WSDL\" & mFacAnt & ".jpg")
+            Kill(mPathDocs & "\" & mFacAnt & ".jpg")
         Catch ex As Exception
         End Try
     End Sub
@@ -417,7 +417,19 @@ Partial Public Class Facturacion
     End Sub
 
     Private Sub Compacta_Bk()
-
+        Try
+            Using zip = System.IO.Compression.ZipFile.Open(mPathDocs & "\WSDL\Docs\" & mArch & ".zip", System.IO.Compression.ZipArchiveMode.Create)
+                For Each ext In {".pdf", ".xml"}
+                    System.IO.Compression.ZipFileExtensions.CreateEntryFromFile(zip, mPathDocs & "\WSDL\Docs\" & mArch & ext, mArch & ext)
+                Next
+            End Using
+        Catch ex As Exception
+            ' A ZIP without both documents is no ZIP: Copiar_Docs then counts the copy failed.
+            Try
+                Kill(mPathDocs & "\WSDL\Docs\" & mArch & ".zip")
+            Catch exKill As Exception
+            End Try
+        End Try
     End Sub
 
     ''' <summary>

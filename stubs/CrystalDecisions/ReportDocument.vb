@@ -1,7 +1,7 @@
 ' Stand-in for the Crystal Reports engine, a renderer with a Windows-only runtime that no
 ' package registry serves. It keeps only what Crear_Pdf2 calls: it reads no .rpt file, and
 ' Export writes a plain one-font PDF listing each parameter with its value, then one line per
-' data row with that row's text and number columns.
+' data row with that row's text and number columns (long texts such as seals left out).
 Imports System.Collections.Generic
 Imports System.Data
 Imports System.IO
@@ -73,9 +73,10 @@ Namespace CrystalDecisions.CrystalReports.Engine
                 For Each fila As DataRow In _datos.Rows
                     Dim partes As New List(Of String)
                     For Each col As DataColumn In _datos.Columns
-                        If col.DataType Is GetType(Byte()) OrElse fila.IsNull(col) Then Continue For
-                        Dim texto = Convert.ToString(fila(col)).Trim()
-                        If texto <> "" Then partes.Add(texto)
+                        Dim valor = fila(col)
+                        If Not (TypeOf valor Is String OrElse TypeOf valor Is Decimal OrElse TypeOf valor Is Double OrElse TypeOf valor Is Integer) Then Continue For
+                        Dim texto = Convert.ToString(valor).Trim()
+                        If texto <> "" AndAlso texto.Length <= 60 Then partes.Add(texto)
                     Next
                     lineas.Add(String.Join(" | ", partes))
                 Next

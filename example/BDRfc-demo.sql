@@ -1,0 +1,11 @@
+-- Demo rows for BDRfc_<key>_<year>: parameters, version, concepts, cities, branch, IVA rates
+-- and one customer. The SMTP server and the branch's sales server point at this machine.
+INSERT INTO RfcParametros VALUES ('0001', NULL, NULL, NULL, NULL, NULL, '3.3', NULL, NULL, '0001', NULL, '0', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, 'A', 'C:\SAT\csd_demo.key', 'demo1234', 'C:\SAT\csd_demo.cer', '30001000000500003416', NULL, '', '', '100', '64000', 'MONTERREY', '001', '127.0.0.1', '', '1', '10025', 'facturas@tienda-demo.test', 'demo', 'Factura electrónica', 'Gracias por su compra.', '', '0000000000100000000000000000000000000000001100000000000000000000000000000000000000000000000000000000', 'AV. CONSTITUCION', 'CENTRO', NULL, 'EKU9003173C9', 'MONTERREY, NUEVO LEON', 0, NULL, 'Este documento es una representación impresa de un CFDI.', NULL, NULL, NULL, NULL, '', NULL, '0', 16, 1, 'demo', 'demo-pac', '', NULL, 'AV. CONSTITUCION', '100', 'CENTRO', '001', '64000', 'MONTERREY', 601, 1, 1, 'General de Ley Personas Morales', 'Efectivo', 'Efectivo', 1, 0, 'TIENDA DEMO S.A. DE C.V.', '0', '0', '20260101 00:00:00', 3, 'T', NULL, NULL, NULL, NULL, NULL, NULL, '601 General de Ley Personas Morales', '01 Efectivo', 'PUE Pago en una sola exhibición', 'G03 Gastos en general', 'SPR190613I52', NULL, 36500);
+INSERT INTO RfcVersion VALUES ('1111111111111111111111111111111111111111111111111111111111111111111111111111111111111111111111111111');
+INSERT INTO rfcConceptos VALUES ('0000', 'VENTA', 0, 'PIEZA', '01010101', 'H87', '', 'No existe en el catálogo', 'Pieza');
+INSERT INTO rfcConceptos VALUES ('0001', 'CONSUMO DE ALIMENTOS', 0, 'SERVICIO', '90101501', 'E48', '', 'Restaurantes', 'Unidad de servicio');
+INSERT INTO RfcCiudades VALUES ('001', 'MONTERREY', 'NUEVO LEON', 'MEXICO');
+INSERT INTO RfcSuc VALUES ('001', 'SUCURSAL CENTRO', '127.0.0.1,14330');
+INSERT INTO RfcIvas VALUES ('0', 0);
+INSERT INTO RfcIvas VALUES ('3', 16);
+INSERT INTO RfcClientes VALUES ('00001', 'GODE561231GR8', '', 'ROSA MARIA GOMEZ DIAZ', 'CALLE HIDALGO', 'OBISPADO', '64060', '', '', 'WEB', '', '1', '1', '', 'rosa.gomez@cliente-demo.test', '250', 'MONTERREY', '', '', 'MONTERREY', 'NUEVO LEON', 'MEXICO', '', '', '', '');
