@@ -78,7 +78,11 @@ Namespace CrystalDecisions.CrystalReports.Engine
                         Dim texto = Convert.ToString(valor).Trim()
                         If texto <> "" AndAlso texto.Length <= 60 Then partes.Add(texto)
                     Next
-                    lineas.Add(String.Join(" | ", partes))
+                    ' Long rows wrap at the page width.
+                    Dim renglon As String = String.Join(" | ", partes)
+                    For inicio = 0 To renglon.Length - 1 Step 115
+                        lineas.Add(renglon.Substring(inicio, Math.Min(115, renglon.Length - inicio)))
+                    Next
                 Next
             End If
             File.WriteAllBytes(destino.DiskFileName, EscribirPdf(lineas))
@@ -93,8 +97,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
             For p = 0 To totalPaginas - 1
                 Dim contenido As New StringBuilder("BT /F1 8 Tf 10 TL 36 806 Td" & vbLf)
                 For Each linea In lineas.Skip(p * porPagina).Take(porPagina)
-                    Dim recorte = If(linea.Length > 150, linea.Substring(0, 150), linea)
-                    contenido.Append("(" & recorte.Replace("\", "\\").Replace("(", "\(").Replace(")", "\)") & ") Tj T*" & vbLf)
+                    contenido.Append("(" & linea.Replace("\", "\\").Replace("(", "\(").Replace(")", "\)") & ") Tj T*" & vbLf)
                 Next
                 contenido.Append("ET")
                 paginas.Add(4 + p * 2)
