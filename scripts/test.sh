@@ -7,7 +7,8 @@ work=${VALREVEX_WORK:-$root/work/test}
 bash "$root/scripts/build.sh"
 bash "$root/scripts/standins.sh" start "$work"
 trap 'bash "$root/scripts/standins.sh" stop "$work"' EXIT
-runner=$(ls "$HOME"/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+packages=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')
+runner=$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 set +e
 (cd "$work/run" && VALREVEX_RUN="$work/run" VALREVEX_MAIL="$work/mail" mono "$runner" "$root/tests/bin/Debug/net48/ValreVex.Tests.dll" -parallel none) | tee "$work/logs/tests.log"
 status=${PIPESTATUS[0]}
