@@ -13,7 +13,6 @@ Friend Class Sesion
     Private ReadOnly _red As NetworkStream
     Private _paquete As Integer = 4096
     Private _base As SqliteConnection
-    Private _baseNombre As String = ""
 
     Public Sub New(ByVal cliente As TcpClient)
         _cliente = cliente
@@ -130,19 +129,19 @@ Friend Class Sesion
         _paquete = Math.Max(512, Math.Min(32767, BitConverter.ToInt32(datos, 8)))
         Dim ib = BitConverter.ToUInt16(datos, 68)
         Dim cch = BitConverter.ToUInt16(datos, 70)
-        _baseNombre = Encoding.Unicode.GetString(datos, ib, cch * 2)
-        If _baseNombre = "" OrElse Not File.Exists(RutaBase(_baseNombre)) Then
+        Dim baseNombre = Encoding.Unicode.GetString(datos, ib, cch * 2)
+        If baseNombre = "" OrElse Not File.Exists(RutaBase(baseNombre)) Then
             Enviar(&H4, Tokens(Sub(w)
-                                   ErrorToken(w, 4060, "Cannot open database """ & _baseNombre & """ requested by the login. The login failed.", 11)
+                                   ErrorToken(w, 4060, "Cannot open database """ & baseNombre & """ requested by the login. The login failed.", 11)
                                    ErrorToken(w, 18456, "Login failed for user 'sa'.", 14)
                                    Done(w, &H2, 0)
                                End Sub))
             Return False
         End If
-        _base = New SqliteConnection("Data Source=" & RutaBase(_baseNombre) & ";Mode=ReadWrite")
+        _base = New SqliteConnection("Data Source=" & RutaBase(baseNombre) & ";Mode=ReadWrite")
         _base.Open()
         Enviar(&H4, Tokens(Sub(w)
-                               CambioEntorno(w, 1, _baseNombre, "master")
+                               CambioEntorno(w, 1, baseNombre, "master")
                                w.Write(CByte(&HE3)) : w.Write(CUShort(1 + 1 + Intercalacion.Length + 1))
                                w.Write(CByte(7)) : w.Write(CByte(Intercalacion.Length)) : w.Write(Intercalacion) : w.Write(CByte(0))
                                CambioEntorno(w, 4, _paquete.ToString(), "4096")
