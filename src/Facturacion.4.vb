@@ -212,7 +212,7 @@ Partial Public Class Facturacion
             dapCardex.Fill(dasCardex, "tabCdx")
             davCardex = New DataView
             davCardex = dasCardex.Tables("tabCdx").DefaultView
-            dapCdx.Dispose()
+            dapCardex.Dispose()
 
         Catch ex As Exception
             WriteErrorLog("CargaFormatoGrid: " + ex.Message)
@@ -339,7 +339,7 @@ Partial Public Class Facturacion
     Private Sub Copiar_Docs()
         mbolErrCop = False
         mArch = mFeSer + StrDup(8 - Len(intFactX.ToString.Trim), "0") + intFactX.ToString.Trim() + " " + Format(datFechX, "dd-MM-yyyy") + " " + strNombX
-        mArchTemp = mFeSer + StrDup(8 - Len(intFactX.ToString.Trim()), "0")
+        mArchTemp = mFeSer + StrDup(8 - Len(intFactX.ToString.Trim()), "0") + intFactX.ToString.Trim()
 
         'Borrar ZIP's previos
         Try
@@ -389,7 +389,8 @@ Partial Public Class Facturacion
     Public Sub Finalizar_Rfc()
         cmdCdx.Dispose()
         dapCdx.Dispose()
-        darCdx.Close()
+        ' The reader is Nothing when the connection or the query failed before it was made.
+        If darCdx IsNot Nothing Then darCdx.Close()
         cnnBDRFC.Close()
         cnnBDRFC.Dispose()
     End Sub
@@ -459,7 +460,7 @@ Partial Public Class Facturacion
         Finally
             cmdFolioF.Dispose()
             dapFolioF.Dispose()
-            darFolioF.Close()
+            If darFolioF IsNot Nothing Then darFolioF.Close()
             cnnBDRFCfolio.Close()
             cnnBDRFCfolio.Dispose()
         End Try
@@ -504,7 +505,7 @@ Partial Public Class Facturacion
             mBolProcessError = True
         Finally
             dapClientes.Dispose()
-            darClientes.Close()
+            If darClientes IsNot Nothing Then darClientes.Close()
             cnnBDRFC.Close()
             cnnBDRFC.Dispose()
         End Try

@@ -113,7 +113,7 @@ Partial Public Class Facturacion
             Try
                 cmdDatos.Dispose()
                 dapDatos.Dispose()
-                DarDatos.Close()
+                If DarDatos IsNot Nothing Then DarDatos.Close()
                 cnnBDWeb.Close()
                 cnnBDWeb.Dispose()
             Catch ex As Exception
@@ -205,7 +205,9 @@ Partial Public Class Facturacion
                     davCdx = dasCdx.Tables("tabCdx").DefaultView
                 End If
             Catch ex As Exception
-
+                ' No items are taken from an earlier view; TicketSearch then finds none.
+                WriteErrorLog("Leer Plus: " + ex.Message)
+                davCdx = New DataView
             Finally
                 cmdCdx.Dispose()
                 dapCdx.Dispose()
@@ -381,11 +383,11 @@ Partial Public Class Facturacion
                 End If
             End If
         Catch ex As Exception
-
+            WriteErrorLog("Leer Concepto2: " + ex.Message)
         Finally
             cmdConceptos.Dispose()
             dapConceptos.Dispose()
-            darConceptos.Close()
+            If darConceptos IsNot Nothing Then darConceptos.Close()
             cnnBDRFC.Close()
             cnnBDRFC.Dispose()
 
@@ -528,11 +530,15 @@ Partial Public Class Facturacion
                 End If
             End If
         Catch ex As Exception
-
+            ' RFCSearch reads mBolProcessError, so a failed read is not taken for a missing
+            ' customer.
+            mDllMsg = ex.Message.ToString
+            WriteErrorLog("Leer Rfc: " + mDllMsg)
+            mBolProcessError = True
         Finally
 
             dapClientes.Dispose()
-            darClientes.Close()
+            If darClientes IsNot Nothing Then darClientes.Close()
             cnnBDRFC.Close()
             cnnBDRFC.Dispose()
         End Try

@@ -44,8 +44,12 @@ Partial Public Class Facturacion
             Finalizar_Rfc()
             Return True
         Catch ex As Exception
+            ' A failed check is no proof that the note is free: c() stops on mBolErr.
+            mDllMsg = ex.Message.ToString
+            WriteErrorLog("Verifica Nota: " + mDllMsg)
+            mBolErr = True
             Finalizar_Rfc()
-            Return True
+            Return False
         End Try
     End Function
     '----------------------- Graba en tablas Rfc Clientes y Rfc Folios Internos -------------------------------------------------------------------------------------------------------
@@ -171,7 +175,7 @@ Partial Public Class Facturacion
             cmdCli.Dispose()
             dapCli.Dispose()
             ' The reader is closed so the same connection can run the next lookup.
-            darCli.Close()
+            If darCli IsNot Nothing Then darCli.Close()
         End Try
     End Sub
 
@@ -284,12 +288,18 @@ Partial Public Class Facturacion
         xsltCadenaoriginal = mPathBase & "cadenaoriginal_3_3.xslt"
         esquemaCFDv3 = mPathBase & "cfdv33.xsd"
         bolTimbrar = False
+        ' Stays set unless TimbraCFDI33 gets the document stamped, so a build, seal, schema or
+        ' service failure takes c()'s failure branch.
+        mBolErr = True
         CFDICompleto = New System.Xml.XmlDocument
         CreaCFDI33_XMLWriter()
         ' Blanks are removed before signing so that the signed content is exactly what gets saved
-        ' and stamped.
-        remueveBlancos33()
-        FirmaCFDI33()
+        ' and stamped. A document whose build failed (bolTimbrar False) is neither signed nor
+        ' stamped.
+        If bolTimbrar Then
+            remueveBlancos33()
+            FirmaCFDI33()
+        End If
         ' The temp file is saved and stamping runs only when signing succeeded and the XML passes
         ' the 3.3 schema.
         If okValida Then

@@ -25,7 +25,7 @@ Partial Public Class Facturacion
     ''' and claRedondeo must already be created, and intFolio set, before the call.
     ''' </summary>
     Public Sub CreaCFDI33_XMLWriter()
-        ' modVars.mMoneda is set to MXN here whatever the Moneda attribute below ends up being.
+        ' modVars.mMoneda is MXN, the currency the Moneda attribute below carries with either flag.
         modVars.mMoneda = "MXN"
         modVars.mTipCam = "1"
         modVars.mTipoDeComprobante = "I"
@@ -34,8 +34,8 @@ Partial Public Class Facturacion
         ' Starting rate for every call. Rows without their own aPorcIva keep this value or the one
         ' left by an earlier row.
         decPorcIva = 16
-        ' Any exception ends the build silently: nothing is logged and no flag is set.
-        ' CFDICompleto may then be empty or only partly updated, and the file may not be written.
+        ' Any exception ends the build: it is logged, both connections are closed, and
+        ' bolTimbrar stays False, so Timbrar33 neither signs nor stamps the document.
         Try
             decTotal = 0
             Dim sw As New StringWriter()
@@ -80,7 +80,7 @@ Partial Public Class Facturacion
             If Mid$(modVars.mVecRfc, 43, 1) = "1" Then
                 writer.WriteAttributeString("Moneda", "MXN")
             Else
-                writer.WriteAttributeString("Moneda", "MXP")
+                writer.WriteAttributeString("Moneda", "MXN")
             End If
 
             writer.WriteAttributeString("TipoCambio", "1")
@@ -208,17 +208,18 @@ Partial Public Class Facturacion
                 End Try
 
                 ' With flag 44 off, the shared SAT keys are used and decPorcIva is not reread. It
-                ' carries over from the previous row unless Leer_Iva changes it.
+                ' carries over from the previous row unless Leer_Iva changes it. With it on, a row
+                ' without keys of its own, such as the one-line row, takes the shared keys.
                 If Mid$(modVars.mVecRfc, 44, 1) = "1" Then
                     Try
                         strCveSat = modVars.davCardex(prodcont)("aCveSat")
                     Catch ex As Exception
-                        strCveSat = ""
+                        strCveSat = modVars.mCveSat
                     End Try
                     Try
                         strUniSat = modVars.davCardex(prodcont)("aUniSat")
                     Catch ex As Exception
-                        strUniSat = ""
+                        strUniSat = modVars.mUniSat
                     End Try
                     Try
                         strCveSatDes = modVars.davCardex(prodcont)("aDesCveSat")
@@ -254,8 +255,9 @@ Partial Public Class Facturacion
                 End If
 
 
-                ' CInt throws on a non-numeric aTabIva2. Only the outer handler catches that, and
-                ' it abandons the whole build.
+                ' An empty aTabIva2 counts as table 0, as an empty aTabIva does above. CInt still
+                ' throws on other non-numeric text, and the outer handler abandons the build.
+                If strTabIva2 = "" Then strTabIva2 = "0"
                 If modVars.mTab = CInt(strTabIva2) Then
                     Try
                         modVars.davCardex(prodcont)("aTabIva") = modVars.mCar
@@ -305,14 +307,13 @@ Partial Public Class Facturacion
 
                 'Escribir concepto
                 writer.WriteStartElement(cfdi, "Concepto", cfdinamespace) 'Nodo Concepto Fijo
-                ' ClaveProdServ and ClaveUnidad use the shared modVars keys even when per-row keys
-                ' were read. The per-row keys appear only in the printed text fields set after the
-                ' concept.
-                writer.WriteAttributeString("ClaveProdServ", modVars.mCveSat)
+                ' ClaveProdServ and ClaveUnidad are the row's keys with flag 44 on and the shared
+                ' modVars keys otherwise, the same ones the printed text fields show.
+                writer.WriteAttributeString("ClaveProdServ", strCveSat)
                 writer.WriteAttributeString("NoIdentificacion", strClave)
 
                 writer.WriteAttributeString("Cantidad", Format((decCan), "##0.0000").ToString())
-                writer.WriteAttributeString("ClaveUnidad", modVars.mUniSat)
+                writer.WriteAttributeString("ClaveUnidad", strUniSat)
                 writer.WriteAttributeString("Unidad", strUni)
                 writer.WriteAttributeString("Descripcion", strDescripcion)
 
@@ -485,9 +486,11 @@ Partial Public Class Facturacion
 
             '(Msg051019)(E)
 
-
+            bolTimbrar = True
         Catch ex As Exception
-
+            WriteErrorLog("CreaCFDI33: " + ex.Message)
+            cnnBDWeb.Close()
+            cnnBDRFCIva.Close()
         End Try
     End Sub
     ''' <summary>

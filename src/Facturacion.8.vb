@@ -234,6 +234,13 @@ Partial Public Class Facturacion
             mDllMsg = "Timbrado " & ex.Message
             WriteErrorLog(mDllMsg)
             mBolProcessError = True
+        Finally
+            ' The channel is released after every call; a faulted one can only be aborted.
+            Try
+                com_timbrado_pac.Close()
+            Catch ex As Exception
+                com_timbrado_pac.Abort()
+            End Try
         End Try
 
     End Sub
@@ -294,7 +301,7 @@ Partial Public Class Facturacion
         Finally
             cmdIvas.Dispose()
             dapIvas.Dispose()
-            darIvas.Close()
+            If darIvas IsNot Nothing Then darIvas.Close()
         End Try
 
     End Sub
@@ -461,7 +468,7 @@ Partial Public Class Facturacion
             If Mid(mVecRfc, 43, 1) = "1" Then
                 attrsComprobante("Folio").Value = intFolio
             Else
-                attrsComprobante("folio").Value = intFolio
+                attrsComprobante("Folio").Value = intFolio
             End If
 
             xml.Save(strDocXmlAnt)
@@ -532,6 +539,9 @@ Partial Public Class Facturacion
             Actualiza_datos()
 
         Catch ex As Exception
+            ' c() reads mBolErr, as it does when Actualiza_datos fails.
+            WriteErrorLog("Grabar factura: " + ex.Message)
+            mBolErr = True
         Finally
             dapFacturas.Dispose()
         End Try

@@ -147,6 +147,9 @@ Partial Public Class Facturacion
             cmdDatos = New SqlClient.SqlCommand(strDatos, cnnBDRFC)
             cmdDatos.ExecuteNonQuery()
         Catch ex As Exception
+            ' Logged and flagged for c(), as Actualiza_datos does.
+            WriteErrorLog("Grabar cardex: " + ex.Message)
+            mBolErr = True
         Finally
             cmdDatos.Dispose()
         End Try
@@ -177,7 +180,8 @@ Partial Public Class Facturacion
                 If Mid(mVecRfc, 13, 1) = "1" Then
                     davFactura(n)("aUnitario") = decUni + mdecDsc
                 Else
-                    decDscUni = davCardex(n)("aDsc2") / decCan
+                    decDscUni = 0
+                    If decCan <> 0 Then decDscUni = davCardex(n)("aDsc2") / decCan
                     davFactura(n)("aUnitario") = decUni + decDscUni
                 End If
                 davFactura(n)("aDesCveSat") = davCardex(n)("aDesCveSat")
@@ -194,73 +198,75 @@ Partial Public Class Facturacion
         End If
         modDataView = davFactura
         Try
-            Dim rptDoc As New ReportDocument()
-            Try
-                'Pasamos el DataView a Tabla para usarlo como origen del reporte
-                davCdx = modVars.modDataView
-                Convierte_DataView_en_Tabla()
-                Dim st As String
-                st = mPathDocs & "\WSDL\RPT\Factura.rpt"
-                rptDoc.Load(st)
-                rptDoc.SetDataSource(datTabla)
-                rptDoc.SetParameterValue("NombreEmpresa", modVars.modNombreEmpresa)
-                rptDoc.SetParameterValue("DomicilioEmp", modVars.modDom.Trim & " " & modVars.modNum.Trim)
-                rptDoc.SetParameterValue("ColoniaEmp", modVars.modCol)
-                rptDoc.SetParameterValue("CiudadEmp", modVars.modCiu.Trim & ", " & modVars.modEdo.Trim)
-                rptDoc.SetParameterValue("RfcEmp", modVars.modRfc)
-                rptDoc.SetParameterValue("CpEmp", modVars.modCodPos)
-                rptDoc.SetParameterValue("PaisEmp", modVars.modPai)
-                rptDoc.SetParameterValue("MunicipioEmp", modVars.modMun)
-                rptDoc.SetParameterValue("Moneda", modVars.mMoneda)
-                rptDoc.SetParameterValue("Iva", modVars.mdecIva)
-                rptDoc.SetParameterValue("Piva", modVars.modDecPorIva)
-                rptDoc.SetParameterValue("ImporteTexto", modVars.modImpTxt)
-                rptDoc.SetParameterValue("Reimpresion", modVars.modStaRei)
-                rptDoc.SetParameterValue("Mensaje", modVars.modMensaje)
-                rptDoc.SetParameterValue("LugarExp", modVars.mLugExp)
-                rptDoc.SetParameterValue("Interes", modVars.modInteres)
-                rptDoc.SetParameterValue("Domicilio", modVars.mCliDom.Trim & " " & modVars.mCliNum.Trim)
-                rptDoc.SetParameterValue("Colonia", modVars.mCliCol.Trim)
-                rptDoc.SetParameterValue("Ciudad", modVars.mCliCiu.Trim & ", " & modVars.mCliEdo.Trim)
-                rptDoc.SetParameterValue("Municipio", modVars.mCliMun)
-                rptDoc.SetParameterValue("Cp", modVars.mCliCp)
-                rptDoc.SetParameterValue("Rfc", modVars.mCliRfc)
-                rptDoc.SetParameterValue("Folio", modVars.mCliFol)
-                rptDoc.SetParameterValue("Curp", modVars.mCliCurp)
-                strFolio = modVars.mFeFol.ToString
-                rptDoc.SetParameterValue("FeFolio", StrDup(8 - Len(strFolio.Trim), "0") & strFolio.Trim)
-                rptDoc.SetParameterValue("FeSerie", modVars.mFeSer)
-                rptDoc.SetParameterValue("mMail", modVars.mMail)
-                rptDoc.SetParameterValue("CveCli", modVars.mCliCve)
-                rptDoc.SetParameterValue("TimbradoPor", "Timbrado por " & modVars.mNomPac)
-                rptDoc.SetParameterValue("RegFis", modVars.mRegFis)
-                rptDoc.SetParameterValue("ForPag", modVars.mForPag)
-                rptDoc.SetParameterValue("MetPag", modVars.mMetPagWeb)
-                rptDoc.SetParameterValue("CtaPag", modVars.mCtaPag)
-                rptDoc.SetParameterValue("DomExp", modVars.mDomExe.Trim & " " & modVars.mNumExe.Trim)
-                rptDoc.SetParameterValue("ColExp", modVars.mColExe.Trim)
-                rptDoc.SetParameterValue("CiuExp", modVars.mCiuExe.Trim & ", " & modVars.mEdoExe.Trim)
-                rptDoc.SetParameterValue("MunExp", modVars.mMunExe)
-                rptDoc.SetParameterValue("CpExp", modVars.mCpExe)
-                If Mid(mVecRfc, 43, 1) = "1" Then
-                    rptDoc.SetParameterValue("TipoComprobante", modVars.mTipoDeComprobante)
-                    rptDoc.SetParameterValue("RfcPac", modVars.mRfcPac)
-                    rptDoc.SetParameterValue("TipRel", modVars.mTipRel)
-                    rptDoc.SetParameterValue("UuidRel", modVars.mUuidRel)
-                    rptDoc.SetParameterValue("Descuento", modVars.mdecDsc)
-                End If
-            Catch exRpt As Exception
-            End Try
-            Dim discDestino As New DiskFileDestinationOptions
-            Dim pdfFormatoRtf As New PdfRtfWordFormatOptions
-            discDestino.DiskFileName = mPathPdf & mDoc & ".pdf"
-            With rptDoc.ExportOptions
-                .ExportDestinationType = CrystalDecisions.[Shared].ExportDestinationType.DiskFile
-                .ExportFormatType = CrystalDecisions.[Shared].ExportFormatType.PortableDocFormat
-                .DestinationOptions = discDestino
-                .FormatOptions = pdfFormatoRtf
-            End With
-            rptDoc.Export()
+            Using rptDoc As New ReportDocument()
+                Try
+                    'Pasamos el DataView a Tabla para usarlo como origen del reporte
+                    davCdx = modVars.modDataView
+                    Convierte_DataView_en_Tabla()
+                    Dim st As String
+                    st = mPathDocs & "\WSDL\RPT\Factura.rpt"
+                    rptDoc.Load(st)
+                    rptDoc.SetDataSource(datTabla)
+                    rptDoc.SetParameterValue("NombreEmpresa", modVars.modNombreEmpresa)
+                    rptDoc.SetParameterValue("DomicilioEmp", modVars.modDom.Trim & " " & modVars.modNum.Trim)
+                    rptDoc.SetParameterValue("ColoniaEmp", modVars.modCol)
+                    rptDoc.SetParameterValue("CiudadEmp", modVars.modCiu.Trim & ", " & modVars.modEdo.Trim)
+                    rptDoc.SetParameterValue("RfcEmp", modVars.modRfc)
+                    rptDoc.SetParameterValue("CpEmp", modVars.modCodPos)
+                    rptDoc.SetParameterValue("PaisEmp", modVars.modPai)
+                    rptDoc.SetParameterValue("MunicipioEmp", modVars.modMun)
+                    rptDoc.SetParameterValue("Moneda", modVars.mMoneda)
+                    rptDoc.SetParameterValue("Iva", modVars.mdecIva)
+                    rptDoc.SetParameterValue("Piva", modVars.modDecPorIva)
+                    rptDoc.SetParameterValue("ImporteTexto", modVars.modImpTxt)
+                    rptDoc.SetParameterValue("Reimpresion", modVars.modStaRei)
+                    rptDoc.SetParameterValue("Mensaje", modVars.modMensaje)
+                    rptDoc.SetParameterValue("LugarExp", modVars.mLugExp)
+                    rptDoc.SetParameterValue("Interes", modVars.modInteres)
+                    rptDoc.SetParameterValue("Domicilio", modVars.mCliDom.Trim & " " & modVars.mCliNum.Trim)
+                    rptDoc.SetParameterValue("Colonia", modVars.mCliCol.Trim)
+                    rptDoc.SetParameterValue("Ciudad", modVars.mCliCiu.Trim & ", " & modVars.mCliEdo.Trim)
+                    rptDoc.SetParameterValue("Municipio", modVars.mCliMun)
+                    rptDoc.SetParameterValue("Cp", modVars.mCliCp)
+                    rptDoc.SetParameterValue("Rfc", modVars.mCliRfc)
+                    rptDoc.SetParameterValue("Folio", modVars.mCliFol)
+                    rptDoc.SetParameterValue("Curp", modVars.mCliCurp)
+                    strFolio = modVars.mFeFol.ToString
+                    rptDoc.SetParameterValue("FeFolio", StrDup(8 - Len(strFolio.Trim), "0") & strFolio.Trim)
+                    rptDoc.SetParameterValue("FeSerie", modVars.mFeSer)
+                    rptDoc.SetParameterValue("mMail", modVars.mMail)
+                    rptDoc.SetParameterValue("CveCli", modVars.mCliCve)
+                    rptDoc.SetParameterValue("TimbradoPor", "Timbrado por " & modVars.mNomPac)
+                    rptDoc.SetParameterValue("RegFis", modVars.mRegFis)
+                    rptDoc.SetParameterValue("ForPag", modVars.mForPag)
+                    rptDoc.SetParameterValue("MetPag", modVars.mMetPagWeb)
+                    rptDoc.SetParameterValue("CtaPag", modVars.mCtaPag)
+                    rptDoc.SetParameterValue("DomExp", modVars.mDomExe.Trim & " " & modVars.mNumExe.Trim)
+                    rptDoc.SetParameterValue("ColExp", modVars.mColExe.Trim)
+                    rptDoc.SetParameterValue("CiuExp", modVars.mCiuExe.Trim & ", " & modVars.mEdoExe.Trim)
+                    rptDoc.SetParameterValue("MunExp", modVars.mMunExe)
+                    rptDoc.SetParameterValue("CpExp", modVars.mCpExe)
+                    If Mid(mVecRfc, 43, 1) = "1" Then
+                        rptDoc.SetParameterValue("TipoComprobante", modVars.mTipoDeComprobante)
+                        rptDoc.SetParameterValue("RfcPac", modVars.mRfcPac)
+                        rptDoc.SetParameterValue("TipRel", modVars.mTipRel)
+                        rptDoc.SetParameterValue("UuidRel", modVars.mUuidRel)
+                        rptDoc.SetParameterValue("Descuento", modVars.mdecDsc)
+                    End If
+                Catch exRpt As Exception
+                    WriteErrorLog("error crystal -- " & exRpt.Message)
+                End Try
+                Dim discDestino As New DiskFileDestinationOptions
+                Dim pdfFormatoRtf As New PdfRtfWordFormatOptions
+                discDestino.DiskFileName = mPathPdf & mDoc & ".pdf"
+                With rptDoc.ExportOptions
+                    .ExportDestinationType = CrystalDecisions.[Shared].ExportDestinationType.DiskFile
+                    .ExportFormatType = CrystalDecisions.[Shared].ExportFormatType.PortableDocFormat
+                    .DestinationOptions = discDestino
+                    .FormatOptions = pdfFormatoRtf
+                End With
+                rptDoc.Export()
+            End Using
         Catch ex As Exception
             WriteErrorLog("error crystal -- " & ex.Message)
         End Try
@@ -286,10 +292,11 @@ Partial Public Class Facturacion
         For intI = 0 To modVars.davFactura.Count - 1
             imgtext = dasFactura.Tables("tabFac").Rows(intI)
             Try
+                ' The image is only read, so it is opened for reading.
                 If File.Exists(mPathDocs & "\" & mFacAnt & ".jpg") Then
-                    fs = New FileStream(mPathDocs & "\" & mFacAnt & ".jpg", FileMode.Open)
+                    fs = New FileStream(mPathDocs & "\" & mFacAnt & ".jpg", FileMode.Open, FileAccess.Read)
                 Else
-                    fs = New FileStream("C:\SierraDocs\Imag\sierra6-2.jpg", FileMode.Open)
+                    fs = New FileStream("C:\SierraDocs\Imag\sierra6-2.jpg", FileMode.Open, FileAccess.Read)
                 End If
                 br = New BinaryReader(fs)
                 Dim bs(CInt(fs.Length)) As Byte
@@ -297,8 +304,9 @@ Partial Public Class Facturacion
                 imgtext("aJpg") = bs
             Catch ex As Exception
             Finally
-                br.Close()
-                fs.Close()
+                ' Nothing when the image could not be opened.
+                If br IsNot Nothing Then br.Close()
+                If fs IsNot Nothing Then fs.Close()
             End Try
         Next
         modVars.davFactura = New DataView
@@ -320,6 +328,10 @@ Partial Public Class Facturacion
                 davFactura = dasFactura.Tables("tabFac").DefaultView
             End If
         Catch ex As Exception
+            ' The PDF then has no rows rather than an earlier invoice's.
+            WriteErrorLog("Leer Factura2: " & ex.Message)
+            dasFactura = New DataSet
+            davFactura = dasFactura.Tables.Add("tabFac").DefaultView
         Finally
             dapFactura.Dispose()
             dasFactura.Dispose()
@@ -375,6 +387,10 @@ Partial Public Class Facturacion
             modFunctions.WriteErrorLog("Correo enviado a: " & modVars.mCliEma)
         Catch ex As Exception
             modFunctions.WriteErrorLog("Error al enviar correo: " & ex.Message)
+        Finally
+            ' Releases the attachments' files and the connection whether or not the send worked.
+            msg.Dispose()
+            clien.Dispose()
         End Try
     End Sub
 #End Region

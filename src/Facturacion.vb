@@ -421,7 +421,14 @@ Partial Public Class Facturacion
                 Return False
         End Select
         mSuc = Mid(strSku, 1, 3)
-        mintSuc = CInt(mSuc)
+        Try
+            mintSuc = CInt(mSuc)
+        Catch ex As Exception
+            mDllMsg = "Número de nota inválido..."
+            WriteErrorLog(mDllMsg)
+            mBolProcessError = True
+            Return False
+        End Try
         Try
             mFolX = Mid(strSku, 4, 6)
         Catch ex As Exception
@@ -444,7 +451,15 @@ Partial Public Class Facturacion
         ' The month is zero-padded so this matches strFecTkt, for example "03" plus the four-digit
         ' year. Flag 39 therefore compares month and year only.
         strFecAct = StrDup(2 - Len(Now.Month.ToString), "0") + Now.Month.ToString + Now.Year.ToString
-        mdatFecTkt = DateSerial("20" + Mid(mFecX, 5, 2), Mid(mFecX, 1, 2), Mid(mFecX, 3, 2))
+        ' Date digits that cannot be turned into a date make the ticket invalid.
+        Try
+            mdatFecTkt = DateSerial("20" + Mid(mFecX, 5, 2), Mid(mFecX, 1, 2), Mid(mFecX, 3, 2))
+        Catch ex As Exception
+            mDllMsg = "Número de nota inválido..."
+            WriteErrorLog(mDllMsg)
+            mBolProcessError = True
+            Return False
+        End Try
         If Mid(mVecRfc, 39, 1) = "1" Then
             If strFecTkt = strFecAct Then
 
@@ -456,8 +471,8 @@ Partial Public Class Facturacion
             End If
         Else
             Try
-                ' If the date digits cannot be turned into a date, the age is taken as 0 days and
-                ' the age check below passes.
+                ' Date digits that cannot be turned into a date were rejected above; if this
+                ' still fails, the age is taken as 0 days and the age check below passes.
                 intDias = DateDiff(DateInterval.Day, DateSerial("20" + Mid(mFecX, 5, 2), Mid(mFecX, 1, 2), Mid(mFecX, 3, 2)), Now)
             Catch ex As Exception
                 intDias = 0
@@ -570,7 +585,11 @@ Partial Public Class Facturacion
                     Return False
                 End If
             End If
+            ' A failed read sets mBolProcessError and leaves its error in mDllMsg, so an
+            ' existing customer is not reported as missing.
+            mBolProcessError = False
             Leer_Rfc()
+            If mBolProcessError Then Return False
             If Not mExisteRfc Then
                 mDllMsg = "No se encontro cliente!!"
                 WriteErrorLog(mDllMsg)
@@ -584,7 +603,11 @@ Partial Public Class Facturacion
     End Function
     Public Function c() As Boolean
         'Proceso de 2-Generar CFDI
+        mBolErr = False
         If Not Verifica_Nota() Then
+            ' When the check itself failed, mBolErr is set and mDllMsg holds the error: nothing
+            ' is invoiced and nothing is reported as already invoiced.
+            If mBolErr Then Return False
             ' mFec and mCli are read from mDllMsg and mDllStatus before those fields are
             ' overwritten below, so this order must stay. The folio is padded to 8 digits; folio
             ' "123" with serie "A" gives "A00000123".
@@ -621,6 +644,13 @@ Partial Public Class Facturacion
             ' The invoice and cardex rows are written only after stamping succeeded.
             Grabar_factura()
             Grabar_cardex()
+            ' A stamped invoice whose record or cardex rows could not be written is not
+            ' reported as done; the PDF and mail still go out.
+            If mBolErr Then
+                mDllStatus = "400"
+                mDllMsg = "Error al grabar factura..."
+                WriteErrorLog(mDllMsg)
+            End If
             ' With flag 43 set, the PDF gets the second regime, payment method and use fields. In
             ' both branches the original mLugExp is kept in mLugExp2 and replaced by the postal
             ' code.

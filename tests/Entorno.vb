@@ -14,6 +14,7 @@ Friend Module Entorno
 
     Public ReadOnly Anio As String = CStr(Today.Year)
     Public ReadOnly CnnRfc As String = "Data Source=127.0.0.1,14330;User ID=sa;Password=x;Initial Catalog=BDRfc_DEMO_" & Anio & ";POOLING=FALSE"
+    Public Const CnnWeb As String = "Data Source=127.0.0.1,14330;User ID=sa;Password=x;Initial Catalog=BDWeb;POOLING=FALSE"
     Public Const Rfc As String = "GODE561231GR8"
 
     Public Function Facturar(ByVal correo As String, ByVal ticket As String, Optional ByVal rfcCliente As String = Rfc) As ValreVex.classResponse
@@ -21,7 +22,11 @@ Friend Module Entorno
     End Function
 
     Public Function Consultar(ByVal sql As String, ByVal ParamArray valores As Object()) As DataTable
-        Using cnn As New SqlConnection(CnnRfc), cmd As New SqlCommand(sql, cnn)
+        Return ConsultarEn(CnnRfc, sql, valores)
+    End Function
+
+    Public Function ConsultarEn(ByVal conexion As String, ByVal sql As String, ByVal ParamArray valores As Object()) As DataTable
+        Using cnn As New SqlConnection(conexion), cmd As New SqlCommand(sql, cnn)
             For i = 0 To valores.Length - 1
                 cmd.Parameters.AddWithValue("@p" & i, valores(i))
             Next

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports Xunit
 
 ''' <summary>Factura as a host calls it, with the stand-ins running.</summary>
@@ -14,7 +15,10 @@ Public Class FacturaTests
     Public Sub FacturaUnTicketPorArticulos()
         Dim correo = "articulos@cliente-demo.test"
         Dim facturacion As New ValreVex.Facturacion()
+        ' One item has an empty IVA table, which counts as table 0.
+        ConsultarEn(CnnWeb, "UPDATE WebCdx SET WebCdx_TablaIva = '' WHERE WebCdx_Fol = '000102' AND WebCdx_Plu = '2003'")
         Dim r = facturacion.Factura(correo, "Cliente de prueba", Rfc, "0010001021201261", "127.0.0.1", Environment.CurrentDirectory)
+        ConsultarEn(CnnWeb, "UPDATE WebCdx SET WebCdx_TablaIva = '3' WHERE WebCdx_Fol = '000102' AND WebCdx_Plu = '2003'")
         Assert.Equal("200", r.Status)
         Assert.Equal("A", r.Serie)
         Assert.Matches("^[0-9A-F]{8}-[0-9A-F]{4}-", r.UUID)
@@ -24,6 +28,8 @@ Public Class FacturaTests
         For Each plu In {"2001", "2002", "2003"}
             Assert.Contains("NoIdentificacion=""" & plu & """", xml)
         Next
+        ' Flag 44: each concept carries its item's SAT keys, not those of concept 0000.
+        Assert.Equal(3, Regex.Matches(xml, "ClaveProdServ=""90101501""").Count)
         Dim pdf = File.ReadAllText(Archivos(nombre.Replace("\Cfd\", "\Pdf\")).Single(Function(f) f.EndsWith(".pdf")), Text.Encoding.GetEncoding(28591))
         Assert.Contains("ImporteTexto: DOSCIENTOS CUARENTA Y NUEVE PESOS 40/100 M.N.", pdf)
         Assert.Contains("PAPAS A LA FRANCESA", pdf)
@@ -58,6 +64,21 @@ Public Class FacturaTests
     End Sub
 
     <Fact>
+    Public Sub FacturaConLosParametrosDeTexto()
+        ' Flag 43 off leaves the days of validity unread, so a load with the flag on sets them first.
+        Assert.Equal("No se encontro cliente!!", Facturar("x@cliente-demo.test", "0010001011201264", "XEXX010101000").opcion)
+        Dim vector = CStr(Consultar("SELECT RfcParametros_VectorConfiguracion FROM RfcParametros").Rows(0)(0))
+        ConParametro("RfcParametros_VectorConfiguracion", vector.Substring(0, 42) & "0" & vector.Substring(43),
+            Sub()
+                Dim r = Facturar("texto@cliente-demo.test", "0010001011201264")
+                Assert.Equal("200", r.Status)
+                Dim xml = File.ReadAllText(Archivos("C:\SierraDocs\FE\Ventas\Cfd\" & Anio & "\A" & r.Folio.PadLeft(8, "0"c) & " ").Single())
+                Assert.Contains("Moneda=""MXN""", xml)
+                Assert.Equal(r.UUID, Consultar("SELECT RfcFacturas_Uuid FROM RfcFacturas WHERE RfcFacturas_Folio = @p0 AND RfcFacturas_Tipo = 'F'", CInt(r.Folio)).Rows(0)(0))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ElMismoTicketOtraVezDevuelveLaPrimeraFactura()
         Dim primera = Facturar("repetida@cliente-demo.test", "0010001041201265")
         Assert.Equal("200", primera.Status)
@@ -69,15 +90,19 @@ Public Class FacturaTests
 
     <Fact>
     Public Sub UnTimbradoRechazadoRegistraElFolioNoTimbrado()
-        ConParametro("RfcParametros_PswPac", "clave-que-el-pac-no-conoce",
-            Sub()
-                Dim r = Facturar("rechazo@cliente-demo.test", "0010001051201262")
-                Assert.Equal("Error al generar factura...", r.opcion)
-                Assert.Equal("400", r.Status)
-            End Sub)
-        Dim folioTomado = Consultar("SELECT RfcFolios_Numero FROM RfcFolios WHERE RfcFolios_Clave = 'F'").Rows(0)(0)
-        Dim registro = Consultar("SELECT RfcFacturas_Tipo FROM RfcFacturas WHERE RfcFacturas_Folio = @p0 AND RfcFacturas_Rfc = 'NO TIMBRADA'", folioTomado)
-        Assert.Equal("Z", registro.Rows(0)(0))
+        ' The PAC refuses the account, or the seal can't be opened: nothing is invoiced or mailed.
+        For Each caso In {(Columna:="RfcParametros_PswPac", Correo:="rechazo@cliente-demo.test"), (Columna:="RfcParametros_PswSello", Correo:="sello@cliente-demo.test")}
+            ConParametro(caso.Columna, "clave-equivocada",
+                Sub()
+                    Dim r = Facturar(caso.Correo, "0010001051201262")
+                    Assert.Equal("Error al generar factura...", r.opcion)
+                    Assert.Equal("400", r.Status)
+                End Sub)
+            Dim folioTomado = Consultar("SELECT RfcFolios_Numero FROM RfcFolios WHERE RfcFolios_Clave = 'F'").Rows(0)(0)
+            Dim registro = Consultar("SELECT RfcFacturas_Tipo FROM RfcFacturas WHERE RfcFacturas_Folio = @p0 AND RfcFacturas_Rfc = 'NO TIMBRADA'", folioTomado)
+            Assert.Equal("Z", registro.Rows(0)(0))
+            Assert.Empty(Correos(caso.Correo))
+        Next
     End Sub
 
     <Fact>
@@ -106,6 +131,9 @@ Public Class FacturaTests
     Public Sub RechazosSinLlegarALasBases()
         Assert.Equal("Número de nota inválido...", Facturar("x@cliente-demo.test", "00100010512012").opcion)
         Assert.Equal("Número de nota inválido...", Facturar("x@cliente-demo.test", "0010001051201263").opcion)
+        ' A branch or a date that is not digits.
+        Assert.Equal("Número de nota inválido...", Facturar("x@cliente-demo.test", "AB10001051201262").opcion)
+        Assert.Equal("Número de nota inválido...", Facturar("x@cliente-demo.test", "00100010512XX262").opcion)
         Assert.Equal("RFC no valido!!", Facturar("x@cliente-demo.test", "0010001051201262", "GODE561231").opcion)
         Assert.Equal("RFC no valido!!", Facturar("x@cliente-demo.test", "0010001051201262", "GODE561231GRX").opcion)
         Dim url = "C:\SierraDocs\WSDL\Url.txt"

@@ -38,6 +38,7 @@ End Namespace
 Namespace CrystalDecisions.CrystalReports.Engine
 
     Public Class ReportDocument
+        Implements IDisposable
         Private ReadOnly _parametros As New List(Of KeyValuePair(Of String, Object))
         Private _datos As DataTable
         Private _ruta As String
@@ -86,6 +87,12 @@ Namespace CrystalDecisions.CrystalReports.Engine
                 Next
             End If
             File.WriteAllBytes(destino.DiskFileName, EscribirPdf(lineas))
+        End Sub
+
+        ' Releases what the document holds, as the engine's report does when its job ends.
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _parametros.Clear()
+            _datos = Nothing
         End Sub
 
         Private Shared Function EscribirPdf(ByVal lineas As List(Of String)) As Byte()
