@@ -130,17 +130,17 @@ Module modVars
     Public mPathDocs As String = "C:\SierraDocs"
     Public mBolProcessError As Boolean = False
     ''' <summary>
-    ''' Built from a zero-length char array, so these fields start as empty strings rather than
-    ''' Nothing. Length and string methods can be called on them before any assignment.
+    ''' These fields start as empty strings rather than Nothing, so Length and string methods can
+    ''' be called on them before any assignment.
     ''' </summary>
-    Public mDllTicket As String = New String(CType("", Char()))
-    Public mDllRFC As String = New String(CType("", Char()))
-    Public mDllNombre As String = New String(CType("", Char()))
-    Public mDllCorreo As String = New String(CType("", Char()))
-    Public mDllProd As String = New String(CType("", Char()))
-    Public mDllFolio As String = New String(CType("", Char()))
-    Public mDllStatus As String = New String(CType("", Char()))
-    Public mDllUUID As String = New String(CType("", Char()))
-    Public mDllMsg As String = New String(CType("", Char()))
-    Public mDllSerie As String = New String(CType("", Char()))
+    Public mDllTicket As String = ""
+    Public mDllRFC As String = ""
+    Public mDllNombre As String = ""
+    Public mDllCorreo As String = ""
+    Public mDllProd As String = ""
+    Public mDllFolio As String = ""
+    Public mDllStatus As String = ""
+    Public mDllUUID As String = ""
+    Public mDllMsg As String = ""
+    Public mDllSerie As String = ""
 End Module
