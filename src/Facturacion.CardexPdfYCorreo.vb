@@ -147,7 +147,7 @@ Partial Public Class Facturacion
             cmdDatos = New SqlClient.SqlCommand(strDatos, cnnBDRFC)
             cmdDatos.ExecuteNonQuery()
         Catch ex As Exception
-            ' Logged and flagged for c(), as Actualiza_datos does.
+            ' Logged and flagged for GenerateCFDI(), as Actualiza_datos does.
             WriteErrorLog("Grabar cardex: " + ex.Message)
             mBolErr = True
         Finally

@@ -44,7 +44,7 @@ Partial Public Class Facturacion
             Finalizar_Rfc()
             Return True
         Catch ex As Exception
-            ' A failed check is no proof that the note is free: c() stops on mBolErr.
+            ' A failed check is no proof that the note is free: GenerateCFDI() stops on mBolErr.
             mDllMsg = ex.Message.ToString
             WriteErrorLog("Verifica Nota: " + mDllMsg)
             mBolErr = True
@@ -289,7 +289,7 @@ Partial Public Class Facturacion
         esquemaCFDv3 = mPathBase & "cfdv33.xsd"
         bolTimbrar = False
         ' Stays set unless TimbraCFDI33 gets the document stamped, so a build, seal, schema or
-        ' service failure takes c()'s failure branch.
+        ' service failure takes GenerateCFDI()'s failure branch.
         mBolErr = True
         CFDICompleto = New System.Xml.XmlDocument
         CreaCFDI33_XMLWriter()

@@ -539,7 +539,7 @@ Partial Public Class Facturacion
             Actualiza_datos()
 
         Catch ex As Exception
-            ' c() reads mBolErr, as it does when Actualiza_datos fails.
+            ' GenerateCFDI() reads mBolErr, as it does when Actualiza_datos fails.
             WriteErrorLog("Grabar factura: " + ex.Message)
             mBolErr = True
         Finally

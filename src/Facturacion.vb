@@ -335,7 +335,7 @@ Partial Public Class Facturacion
         If PrepInitialData() Then
             If TicketSearch(stTicket) Then
                 If RFCSearch(stRFC) Then
-                    c()
+                    GenerateCFDI()
                 End If
             End If
         End If
@@ -390,7 +390,7 @@ Partial Public Class Facturacion
             End If
             Autorizar_Sistema()
             Leer_Concepto0000()
-            ' Forcing flag 35 to "0" means that whenever stamping fails in c(),
+            ' Forcing flag 35 to "0" means that whenever stamping fails in GenerateCFDI(),
             ' Registrar_FolioNoTimbrado always runs and records the folio taken before the
             ' failure.
             Mid(mVecRfc, 35, 1) = "0"
@@ -601,7 +601,7 @@ Partial Public Class Facturacion
             End If
         End If
     End Function
-    Public Function c() As Boolean
+    Public Function GenerateCFDI() As Boolean
         'Proceso de 2-Generar CFDI
         mBolErr = False
         If Not Verifica_Nota() Then
