@@ -26,14 +26,11 @@ Imports zxing.common
 Imports Microsoft.VisualBasic
 Partial Public Class Facturacion
 
-#Region "VARIABLES"
-#End Region
-
 #Region "Grabar_cardex"
     Private Sub Grabar_cardex()
         cnnBDRFC.ConnectionString = mstrCnnBDRFC
         cnnBDRFC.Open()
-        Dim instante As String = Format(Now, "yyyyMMdd HH:mm:ss").ToString
+        Dim instante As String = Format(Now, "yyyyMMdd HH:mm:ss")
         For intI = 0 To davCardex.Count - 1
             Try
                 strClave = davCardex(intI)("aClave").Trim
@@ -299,8 +296,7 @@ Partial Public Class Facturacion
                     fs = New FileStream("C:\SierraDocs\Imag\sierra6-2.jpg", FileMode.Open, FileAccess.Read)
                 End If
                 br = New BinaryReader(fs)
-                Dim bs(CInt(fs.Length)) As Byte
-                bs = br.ReadBytes(Convert.ToInt32((fs.Length)))
+                Dim bs() As Byte = br.ReadBytes(Convert.ToInt32(fs.Length))
                 imgtext("aJpg") = bs
             Catch ex As Exception
             Finally
@@ -309,7 +305,6 @@ Partial Public Class Facturacion
                 If fs IsNot Nothing Then fs.Close()
             End Try
         Next
-        modVars.davFactura = New DataView
         modVars.davFactura = modVars.dasFactura.Tables("tabFac").DefaultView
     End Sub
 #End Region
@@ -324,7 +319,6 @@ Partial Public Class Facturacion
             dasFactura = New DataSet
             dapFactura.Fill(dasFactura, "tabFac")
             If dasFactura IsNot Nothing Then
-                davFactura = New DataView
                 davFactura = dasFactura.Tables("tabFac").DefaultView
             End If
         Catch ex As Exception
@@ -343,7 +337,7 @@ Partial Public Class Facturacion
 
 #Region "Enviar_Correo"
     Public Sub Enviar_Correo()
-        Dim msg As MailMessage = New MailMessage
+        Dim msg As New MailMessage
         Dim clien As SmtpClient = New SmtpClient
         Dim strPathFile As String = mPathPdf & mDoc & ".pdf"
         Dim strPathFile1 As String = mPathCfd & mDoc & ".xml"
@@ -362,7 +356,6 @@ Partial Public Class Facturacion
         clien.Port = CInt(mPtoSmtp)
         clien.Host = modVars.mSvrSmtp
         clien.EnableSsl = bolSsl
-        msg = New MailMessage()
         With msg
             .From = New MailAddress(modVars.mDeEmi)
             If Len(mCliEma) > 0 Then
@@ -398,7 +391,7 @@ Partial Public Class Facturacion
 #Region "Grabar_Mail"
     Private Sub Grabar_Mail()
 
-        strFechaG = Format(Today.Date, "yyyyMMdd").ToString()
+        strFechaG = Format(Today.Date, "yyyyMMdd")
         strAsunto = modVars.mFac & " " & modVars.mFec & modVars.mAsuEmi
 
         strFacturas = "INSERT INTO RfcEnv VALUES (" & PreparaStr(strFechaG) & "," & PreparaStr("A") & "," & PreparaStr(modVars.mCliCve) & "," & PreparaStr(mCliNom) & "," & PreparaStr(mCliEma) & "," & PreparaStr(strAsunto) & "," & PreparaStr(strMensaje) & ")"

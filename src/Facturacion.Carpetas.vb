@@ -10,10 +10,6 @@ Imports System.Data.OleDb
 
 Partial Public Class Facturacion
 
-#Region "Propiedades"
-
-#End Region
-
 #Region "Verifica Carpetas"
     ''' <summary>
     ''' Makes sure every local folder the invoicing uses exists, creating the missing ones. Each
@@ -22,8 +18,7 @@ Partial Public Class Facturacion
     ''' </summary>
     Private Sub Verificar_carpeta()
 
-        Dim RutaCEnv = "C:\BDrive"
-        strDestino = RutaCEnv
+        strDestino = "C:\BDrive"
         ' Directory.Exists also returns False when the path cannot be accessed. MkDir is then
         ' tried and its error is dropped.
         ExisteCarpeta = Directory.Exists(strDestino)
@@ -36,8 +31,7 @@ Partial Public Class Facturacion
             End Try
         End If
 
-        Dim RutaCBje = "C:\BDrive\Zback"
-        strDestino = RutaCBje
+        strDestino = "C:\BDrive\Zback"
         ExisteCarpeta = Directory.Exists(strDestino)
 
         If ExisteCarpeta = False Then
@@ -47,8 +41,7 @@ Partial Public Class Facturacion
             End Try
         End If
 
-        Dim RutaCErr = "C:\TrfRfc"
-        strDestino = RutaCErr
+        strDestino = "C:\TrfRfc"
         ExisteCarpeta = Directory.Exists(strDestino)
 
         If ExisteCarpeta = False Then
@@ -58,20 +51,7 @@ Partial Public Class Facturacion
             End Try
         End If
 
-        Dim Sierra_Docs = "C:\SierraDocs"
-        strDestino = Sierra_Docs
-        ExisteCarpeta = Directory.Exists(strDestino)
-
-        If ExisteCarpeta = False Then
-            Try
-                MkDir(strDestino)
-            Catch ex As Exception
-
-            End Try
-        End If
-
-        Dim SD_FE = "C:\SierraDocs\FE"
-        strDestino = SD_FE
+        strDestino = "C:\SierraDocs"
         ExisteCarpeta = Directory.Exists(strDestino)
 
         If ExisteCarpeta = False Then
@@ -82,8 +62,7 @@ Partial Public Class Facturacion
             End Try
         End If
 
-        Dim FEVent = "C:\SierraDocs\FE\Ventas"
-        strDestino = FEVent
+        strDestino = "C:\SierraDocs\FE"
         ExisteCarpeta = Directory.Exists(strDestino)
 
         If ExisteCarpeta = False Then
@@ -94,8 +73,7 @@ Partial Public Class Facturacion
             End Try
         End If
 
-        Dim FECert = "C:\SierraDocs\FE\Ventas\Cer"
-        strDestino = FECert
+        strDestino = "C:\SierraDocs\FE\Ventas"
         ExisteCarpeta = Directory.Exists(strDestino)
 
         If ExisteCarpeta = False Then
@@ -106,8 +84,7 @@ Partial Public Class Facturacion
             End Try
         End If
 
-        Dim FECFD = "C:\SierraDocs\FE\Ventas\Cfd"
-        strDestino = FECFD
+        strDestino = "C:\SierraDocs\FE\Ventas\Cer"
         ExisteCarpeta = Directory.Exists(strDestino)
 
         If ExisteCarpeta = False Then
@@ -118,8 +95,18 @@ Partial Public Class Facturacion
             End Try
         End If
 
-        Dim FEPDF = "C:\SierraDocs\FE\Ventas\Pdf"
-        strDestino = FEPDF
+        strDestino = "C:\SierraDocs\FE\Ventas\Cfd"
+        ExisteCarpeta = Directory.Exists(strDestino)
+
+        If ExisteCarpeta = False Then
+            Try
+                MkDir(strDestino)
+            Catch ex As Exception
+
+            End Try
+        End If
+
+        strDestino = "C:\SierraDocs\FE\Ventas\Pdf"
         ExisteCarpeta = Directory.Exists(strDestino)
 
         If ExisteCarpeta = False Then
@@ -132,8 +119,7 @@ Partial Public Class Facturacion
 
         ' Yearly subfolder named from modVars.modAno. A new year's folder appears only when this
         ' runs with that year's value set.
-        Dim RutaCFDA = "C:\SierraDocs\FE\Ventas\Cfd\" + modVars.modAno
-        strDestino = RutaCFDA
+        strDestino = "C:\SierraDocs\FE\Ventas\Cfd\" + modVars.modAno
         ExisteCarpeta = Directory.Exists(strDestino)
 
         If ExisteCarpeta = False Then
@@ -144,8 +130,7 @@ Partial Public Class Facturacion
         End If
 
         ' The PDF tree is split by the same year as the Cfd tree.
-        Dim RutaPDFA = "C:\SierraDocs\FE\Ventas\Pdf\" + modVars.modAno
-        strDestino = RutaPDFA
+        strDestino = "C:\SierraDocs\FE\Ventas\Pdf\" + modVars.modAno
         ExisteCarpeta = Directory.Exists(strDestino)
 
         If ExisteCarpeta = False Then
@@ -155,20 +140,7 @@ Partial Public Class Facturacion
             End Try
         End If
 
-        Dim WSDL = "C:\SierraDocs\WSDL"
-        strDestino = WSDL
-        ExisteCarpeta = Directory.Exists(strDestino)
-
-        If ExisteCarpeta = False Then
-            Try
-                MkDir(strDestino)
-            Catch ex As Exception
-
-            End Try
-        End If
-
-        Dim WSDLTEMP = "C:\SierraDocs\WSDL\TEMP"
-        strDestino = WSDLTEMP
+        strDestino = "C:\SierraDocs\WSDL"
         ExisteCarpeta = Directory.Exists(strDestino)
 
         If ExisteCarpeta = False Then
@@ -179,8 +151,18 @@ Partial Public Class Facturacion
             End Try
         End If
 
-        Dim WSDLLOGS = "C:\SierraDocs\WSDL\LOGS"
-        strDestino = WSDLLOGS
+        strDestino = "C:\SierraDocs\WSDL\TEMP"
+        ExisteCarpeta = Directory.Exists(strDestino)
+
+        If ExisteCarpeta = False Then
+            Try
+                MkDir(strDestino)
+            Catch ex As Exception
+
+            End Try
+        End If
+
+        strDestino = "C:\SierraDocs\WSDL\LOGS"
         ExisteCarpeta = Directory.Exists(strDestino)
 
         If ExisteCarpeta = False Then

@@ -77,11 +77,7 @@ Partial Public Class Facturacion
                 writer.WriteAttributeString("FormaPago", modVars.mForPag)
             End If
 
-            If Mid$(modVars.mVecRfc, 43, 1) = "1" Then
-                writer.WriteAttributeString("Moneda", "MXN")
-            Else
-                writer.WriteAttributeString("Moneda", "MXN")
-            End If
+            writer.WriteAttributeString("Moneda", "MXN")
 
             writer.WriteAttributeString("TipoCambio", "1")
             writer.WriteAttributeString("NoCertificado", "")
@@ -312,7 +308,7 @@ Partial Public Class Facturacion
                 writer.WriteAttributeString("ClaveProdServ", strCveSat)
                 writer.WriteAttributeString("NoIdentificacion", strClave)
 
-                writer.WriteAttributeString("Cantidad", Format((decCan), "##0.0000").ToString())
+                writer.WriteAttributeString("Cantidad", Format(decCan, "##0.0000"))
                 writer.WriteAttributeString("ClaveUnidad", strUniSat)
                 writer.WriteAttributeString("Unidad", strUni)
                 writer.WriteAttributeString("Descripcion", strDescripcion)
@@ -321,15 +317,15 @@ Partial Public Class Facturacion
                     ' The document discount is added back once, not per unit. Quantity 2, unit 100
                     ' and discount 10 give ValorUnitario 110.0000, Importe 210.0000 and Descuento
                     ' 10.0000.
-                    writer.WriteAttributeString("ValorUnitario", Format((decUni + modVars.mdecDsc), "##0.0000").ToString())
+                    writer.WriteAttributeString("ValorUnitario", Format((decUni + modVars.mdecDsc), "##0.0000"))
 
-                    writer.WriteAttributeString("Importe", Format((decCan * decUni) + modVars.mdecDsc, "##0.0000").ToString())
+                    writer.WriteAttributeString("Importe", Format((decCan * decUni) + modVars.mdecDsc, "##0.0000"))
 
                 Else
                     ' Unit price and amount come from aUni2, while Base below uses the extension
                     ' built from aUnitario.
-                    writer.WriteAttributeString("ValorUnitario", Format((decUni2X), "##0.0000".ToString()))
-                    writer.WriteAttributeString("Importe", Format((decCan * decUni2X), "##0.0000").ToString())
+                    writer.WriteAttributeString("ValorUnitario", Format(decUni2X, "##0.0000"))
+                    writer.WriteAttributeString("Importe", Format((decCan * decUni2X), "##0.0000"))
 
                 End If
 
@@ -339,12 +335,7 @@ Partial Public Class Facturacion
                     End If
                 Else
                     If decDsc2X > 0 Then
-
-                        If Mid$(modVars.mVecRfc, 13, 1) = "1" Then
-                            writer.WriteAttributeString("Descuento", modVars.mdecDsc.ToString("##0.0000"))
-                        Else
-                            writer.WriteAttributeString("Descuento", decDsc2X.ToString("##0.0000"))
-                        End If
+                        writer.WriteAttributeString("Descuento", decDsc2X.ToString("##0.0000"))
                     End If
 
                 End If
@@ -358,8 +349,8 @@ Partial Public Class Facturacion
                 writer.WriteAttributeString("Impuesto", "002")
                 writer.WriteAttributeString("TipoFactor", "Tasa")
                 ' 16 / 100 is written as "0.160000".
-                writer.WriteAttributeString("TasaOCuota", Format((decPorcIva / 100), "0.000000").ToString())
-                writer.WriteAttributeString("Importe", Format((decIva), "##0.0000").ToString())
+                writer.WriteAttributeString("TasaOCuota", Format((decPorcIva / 100), "0.000000"))
+                writer.WriteAttributeString("Importe", Format(decIva, "##0.0000"))
                 writer.WriteEndElement() 'Cierre Traslado
 
                 writer.WriteEndElement() 'Traslados
@@ -381,22 +372,22 @@ Partial Public Class Facturacion
                         modVars.davCardex(prodcont)("aDesUniSat") = "Clave unidad: " & strUniSat & "  " & strUniSatDes
                 End Select
                 modVars.davCardex(prodcont)("aTraslados") = "Impuestos Trasladados:"
-                modVars.davCardex(prodcont)("aBase") = "Base: " & Format((decExt), "##0.00").ToString()
+                modVars.davCardex(prodcont)("aBase") = "Base: " & Format(decExt, "##0.00")
                 modVars.davCardex(prodcont)("aTipoFactor") = "Tipo de factor:  Tasa"
-                modVars.davCardex(prodcont)("aTasaOCuota") = "Tasa/Cuota:  " & Format((decPorcIva / 100), "0.000000").ToString()
+                modVars.davCardex(prodcont)("aTasaOCuota") = "Tasa/Cuota:  " & Format((decPorcIva / 100), "0.000000")
                 modVars.davCardex(prodcont)("aImpuesto") = "Impuesto:  002  IVA"
-                modVars.davCardex(prodcont)("aImporte") = "Importe:  " & Format((decIva), "##0.00").ToString()
+                modVars.davCardex(prodcont)("aImporte") = "Importe:  " & Format(decIva, "##0.00")
 
                 If Mid$(modVars.mVecRfc, 13, 1) = "1" Then
                     If modVars.mdecDsc > 0 Then
-                        modVars.davCardex(prodcont)("aDescuento") = "Descuento: " & Format((modVars.mdecDsc), "##0.00").ToString()
+                        modVars.davCardex(prodcont)("aDescuento") = "Descuento: " & Format(modVars.mdecDsc, "##0.00")
 
                     Else
                         modVars.davCardex(prodcont)("aDescuento") = ""
                     End If
                 Else
                     If decDsc2X > 0 Then
-                        modVars.davCardex(prodcont)("aDescuento") = "Descuento: " & Format((decDsc2X), "##0.00").ToString()
+                        modVars.davCardex(prodcont)("aDescuento") = "Descuento: " & Format(decDsc2X, "##0.00")
                     Else
 
                         modVars.davCardex(prodcont)("aDescuento") = ""
@@ -443,8 +434,7 @@ Partial Public Class Facturacion
 
                 writer.WriteAttributeString("TipoFactor", "Tasa")
 
-                ' Always evaluates to "0.000000".
-                writer.WriteAttributeString("TasaOCuota", Format(CDbl((0).ToString()) / 100, "0.000000").ToString())
+                writer.WriteAttributeString("TasaOCuota", (0).ToString("0.000000"))
                 writer.WriteEndElement() 'Traslado
             End If
 
@@ -476,13 +466,13 @@ Partial Public Class Facturacion
             decTotal = decTotSub - modVars.mdecDsc + decTotIva
             If modVars.mdecDsc > 0 Then
                 ' Only this in-memory document is updated; the saved file is not rewritten.
-                CFDICompleto.GetElementsByTagName("Comprobante", "http://www.sat.gob.mx/cfd/3")(0).Attributes("Descuento").Value = modVars.mdecDsc.ToString("##0.00")
+                CFDICompleto.GetElementsByTagName("Comprobante", cfdinamespace)(0).Attributes("Descuento").Value = modVars.mdecDsc.ToString("##0.00")
             End If
 
 
-            CFDICompleto.GetElementsByTagName("Comprobante", "http://www.sat.gob.mx/cfd/3")(0).Attributes("SubTotal").Value = decTotSub.ToString("##0.00")
+            CFDICompleto.GetElementsByTagName("Comprobante", cfdinamespace)(0).Attributes("SubTotal").Value = decTotSub.ToString("##0.00")
 
-            CFDICompleto.GetElementsByTagName("Comprobante", "http://www.sat.gob.mx/cfd/3")(0).Attributes("Total").Value = decTotal.ToString("##0.00")
+            CFDICompleto.GetElementsByTagName("Comprobante", cfdinamespace)(0).Attributes("Total").Value = decTotal.ToString("##0.00")
 
             '(Msg051019)(E)
 

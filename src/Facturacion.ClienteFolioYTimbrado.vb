@@ -45,7 +45,7 @@ Partial Public Class Facturacion
             Return True
         Catch ex As Exception
             ' A failed check is no proof that the note is free: GenerateCFDI() stops on mBolErr.
-            mDllMsg = ex.Message.ToString
+            mDllMsg = ex.Message
             WriteErrorLog("Verifica Nota: " + mDllMsg)
             mBolErr = True
             Finalizar_Rfc()
@@ -233,7 +233,7 @@ Partial Public Class Facturacion
 
     Public Sub Crear_Factura_y_Timbrar()
         mFac = strReferencia
-        mFec = Format(Now, "dd-MM-yyyy").ToString
+        mFec = Format(Now, "dd-MM-yyyy")
         mCli = mCliNom
         Elimina_caracteres()
         mDoc = mFeSer & mFac & " " & mFec & " " & mCli

@@ -13,10 +13,6 @@ Imports System.Net.Security
 Partial Public Class Facturacion
 
 
-#Region "Declaraciones Timbrado"
-
-#End Region
-
 #Region "Respaldar Timbrar"
 
     ''' <summary>
@@ -27,7 +23,7 @@ Partial Public Class Facturacion
 
         ' The date part has no separators, so the text does not depend on a regional day/month
         ' order. The same value fills both date positions of the row.
-        strFechaG = Format(Now, "yyyyMMdd HH:mm:ss").ToString
+        strFechaG = Format(Now, "yyyyMMdd HH:mm:ss")
 
         ' Each value is positional, so adding, removing or reordering a column in RfcFacturas
         ' means editing this list to match. mCveRfc fills the RFC key position.

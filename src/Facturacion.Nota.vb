@@ -4,8 +4,6 @@ Imports System.IO
 
 Partial Public Class Facturacion
 
-    'Variables Privadas
-
 #Region "Autorizar empresa"
 
     ''' <summary>
@@ -210,7 +208,6 @@ Partial Public Class Facturacion
             strCardex = "SELECT * FROM vwRfcCardex WHERE aClave='AAAA'"
             dapCardex.SelectCommand = New SqlCommand(strCardex, cnnBDRFC)
             dapCardex.Fill(dasCardex, "tabCdx")
-            davCardex = New DataView
             davCardex = dasCardex.Tables("tabCdx").DefaultView
             dapCardex.Dispose()
 
@@ -287,14 +284,14 @@ Partial Public Class Facturacion
                         ' Every read is by column position under SELECT *. Reordering the view's
                         ' columns changes which values land here. A NULL makes the typed getter
                         ' throw, so each field falls back on its own.
-                        intFactX = CInt(darCdx.GetInt32(0))
+                        intFactX = darCdx.GetInt32(0)
                     Catch ex As Exception
                         intFactX = 0
                     End Try
                     Try
-                        datFechX = CDate(darCdx.GetDateTime(1))
+                        datFechX = darCdx.GetDateTime(1)
                     Catch ex As Exception
-                        datFechX = CDate(Today.Date.ToShortDateString)
+                        datFechX = Today.Date
                     End Try
                     Try
                         strNombX = darCdx.GetString(3).Trim()
@@ -306,7 +303,7 @@ Partial Public Class Facturacion
                     Elimina_caracteres()
                     strNombX = mCli
                     Try
-                        decTotaX = CDec(darCdx.GetDecimal(8))
+                        decTotaX = darCdx.GetDecimal(8)
                     Catch ex As Exception
                         decTotaX = 0
                     End Try
@@ -454,7 +451,7 @@ Partial Public Class Facturacion
                 End If
             End If
         Catch ex As Exception
-            mDllMsg = ex.Message.ToString()
+            mDllMsg = ex.Message
             WriteErrorLog("Leer TktMul: " + mDllMsg)
             mBolProcessError = True
         Finally
@@ -500,7 +497,7 @@ Partial Public Class Facturacion
                 End If
             End If
         Catch ex As Exception
-            mDllMsg = ex.Message.ToString
+            mDllMsg = ex.Message
             WriteErrorLog("Leer SvrVtas: " + mDllMsg)
             mBolProcessError = True
         Finally

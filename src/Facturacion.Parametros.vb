@@ -89,7 +89,6 @@ Partial Public Class Facturacion
                         mfecadCer = ""
                     End Try
                     Try
-                        mFeNumApr = darParametros.ReadString(28)
                         mFeNumApr = darParametros.ReadString(28).Trim
                     Catch ex As Exception
                         mFeNumApr = ""
@@ -491,7 +490,7 @@ Partial Public Class Facturacion
         Catch ex As Exception
             ' Errors are logged and not rethrown, so the caller cannot tell a failed load. Values
             ' read before the failure stay loaded and the rest keep their earlier contents.
-            WriteErrorLog("Leer Parametros: " & ex.Message.ToString)
+            WriteErrorLog("Leer Parametros: " & ex.Message)
         Finally
             cnnBDRFC.Close()
             cnnBDRFC.Dispose()
@@ -525,7 +524,7 @@ Partial Public Class Facturacion
             dapParametros.Dispose()
             darParametros.Close()
         Catch ex As Exception
-            WriteErrorLog("Vector version: " & ex.Message.ToString)
+            WriteErrorLog("Vector version: " & ex.Message)
         Finally
             ' Runs on success and on failure, so the connection is always closed and disposed
             ' here.

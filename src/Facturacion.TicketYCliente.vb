@@ -105,7 +105,7 @@ Partial Public Class Facturacion
                 End If
             End If
         Catch ex As Exception
-            mDllMsg = ex.Message.ToString
+            mDllMsg = ex.Message
             WriteErrorLog(mDllMsg)
             mBolProcessError = True
         Finally
@@ -117,12 +117,11 @@ Partial Public Class Facturacion
                 cnnBDWeb.Close()
                 cnnBDWeb.Dispose()
             Catch ex As Exception
-                mDllMsg = ex.Message.ToString
+                mDllMsg = ex.Message
                 WriteErrorLog(mDllMsg)
                 mBolProcessError = True
             End Try
         End Try
-        Exit Sub
     End Sub
     ''' <summary>
     ''' Fills davCardex with the ticket's items. It uses strcnnBDWeb, which only Leer_Ticket
@@ -201,7 +200,6 @@ Partial Public Class Facturacion
                 dasCdx = New DataSet
                 dapCdx.Fill(dasCdx, "tabCdx")
                 If dasCdx IsNot Nothing Then
-                    davCdx = New DataView
                     davCdx = dasCdx.Tables("tabCdx").DefaultView
                 End If
             Catch ex As Exception
@@ -532,7 +530,7 @@ Partial Public Class Facturacion
         Catch ex As Exception
             ' RFCSearch reads mBolProcessError, so a failed read is not taken for a missing
             ' customer.
-            mDllMsg = ex.Message.ToString
+            mDllMsg = ex.Message
             WriteErrorLog("Leer Rfc: " + mDllMsg)
             mBolProcessError = True
         Finally
@@ -542,7 +540,6 @@ Partial Public Class Facturacion
             cnnBDRFC.Close()
             cnnBDRFC.Dispose()
         End Try
-        Exit Sub
     End Sub
 
 End Class

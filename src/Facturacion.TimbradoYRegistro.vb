@@ -11,10 +11,6 @@ Imports System.Xml.Xsl
 
 Partial Public Class Facturacion
 
-    'Timbrado CFDI 3.3
-
-    'Redondeo
-
     Public Function Valida33() As Boolean
         Dim certFiel As X509Certificate2
         Dim origenFiel As String
@@ -69,7 +65,6 @@ Partial Public Class Facturacion
         Dim reader As XPath.XPathDocument
         reader = New XPath.XPathDocument(sc)
         myXslTrans.Transform(reader, CadenaOriginalWriter)
-        Dim SHA1 As New System.Security.Cryptography.SHA1CryptoServiceProvider
         bufferCadOri.Position = 0
 
         origenFiel = System.Text.Encoding.UTF8.GetString(bufferCadOri.ToArray)
@@ -100,7 +95,6 @@ Partial Public Class Facturacion
 
             'Ccontrol/asignacion sello
             SelloDigital = clave.SignData(bytes, "SHA256")
-            Dim cadenaSello As String = Convert.ToBase64String(SelloDigital)
             If clave.VerifyData(bytes, "SHA256", SelloDigital) = False Then
                 bcfdValido = False
             End If
@@ -138,8 +132,6 @@ Partial Public Class Facturacion
         End If
 
         Try
-            Dim file_extension As String = Path.GetExtension(cfdiXmlTemp)
-
             Dim cfdi_xml_bytes() As Byte
 
             cfdi_xml_bytes = Encoding.UTF8.GetBytes(File.ReadAllText(cfdiXmlTemp))
@@ -184,9 +176,6 @@ Partial Public Class Facturacion
                         Try
                             Dim codigo As Byte() = Convert.FromBase64String(mQrCodeImg)
                             Dim stream As New MemoryStream(codigo, 0, codigo.Length)
-                            Dim arrResults As String()
-                            ReDim arrResults(1)
-
                             Dim barcodeResult1 As New ZXing.BarcodeReader
 
                             Dim myImage As New System.Drawing.Bitmap(stream)
@@ -249,8 +238,7 @@ Partial Public Class Facturacion
 
         Dim xmlTmp As System.Xml.Linq.XDocument = System.Xml.Linq.XDocument.Load(CFDICompleto.CreateNavigator().ReadSubtree())
 
-        Dim elem As System.Xml.Linq.XElement = xmlTmp.Root
-        elem = RemoveAllemptys33(xmlTmp.Root, True)
+        Dim elem As System.Xml.Linq.XElement = RemoveAllemptys33(xmlTmp.Root, True)
         CFDICompleto.Load(elem.CreateReader)
 
         Dim xmldec As XmlDeclaration = CFDICompleto.CreateXmlDeclaration("1.0", "UTF-8", Nothing)
@@ -312,7 +300,7 @@ Partial Public Class Facturacion
             'FORMATO PARA MANDAR EL TOTAL al codigo QR
             total = String.Format("{0:0000000000.000000}", CDbl(totalCFDI))
 
-            Return "?re=" & modRfc.ToString.ToUpper & "&rr=" & mCliRfc.ToString.ToUpper & "&tt=" & total & "&id=" & mUuid.ToString.ToUpper
+            Return "?re=" & modRfc.ToUpper & "&rr=" & mCliRfc.ToUpper & "&tt=" & total & "&id=" & mUuid.ToUpper
 
         Catch ex As Exception
             Return ex.Message
@@ -465,11 +453,7 @@ Partial Public Class Facturacion
             xml.Load(strDocXmlAnt)
             attrsComprobante = xml.GetElementsByTagName("Comprobante", "http://www.sat.gob.mx/cfd/3")(0).Attributes
 
-            If Mid(mVecRfc, 43, 1) = "1" Then
-                attrsComprobante("Folio").Value = intFolio
-            Else
-                attrsComprobante("Folio").Value = intFolio
-            End If
+            attrsComprobante("Folio").Value = intFolio
 
             xml.Save(strDocXmlAnt)
 
@@ -481,11 +465,11 @@ Partial Public Class Facturacion
             Catch ex As Exception
             End Try
 
-            mFecCert = Format(CDate(mFecCert), "yyyy-MM-ddTHH:mm:ss").ToString
+            mFecCert = Format(CDate(mFecCert), "yyyy-MM-ddTHH:mm:ss")
 
             mFolNot = CInt(mFolX)
-            strFechaG = Format(Now(), "yyyyMMdd HH:mm:ss").ToString
-            strFecTkt = Format(mdatFecTkt.Date, "yyyyMMdd HH:mm:ss").ToString
+            strFechaG = Format(Now(), "yyyyMMdd HH:mm:ss")
+            strFecTkt = Format(mdatFecTkt.Date, "yyyyMMdd HH:mm:ss")
             decSubY = claRedondeo.Redondeo(mdecSubTotal, 2)
             decIvaY = claRedondeo.Redondeo(mdecIva, 2)
             'Según el nuevo parámetro de la configuración: Factura SIEMPRE en una Exhibición
@@ -547,10 +531,5 @@ Partial Public Class Facturacion
         End Try
 
     End Sub
-
-
-#Region "Leer Variables XML 3.3"
-
-#End Region
 
 End Class

@@ -612,7 +612,7 @@ Partial Public Class Facturacion
             ' overwritten below, so this order must stay. The folio is padded to 8 digits; folio
             ' "123" with serie "A" gives "A00000123".
             mFeSer = mDllSerie.TrimEnd
-            mFac = mDllFolio.ToString.PadLeft(8, "0"c).TrimEnd
+            mFac = mDllFolio.PadLeft(8, "0"c).TrimEnd
             mFec = mDllMsg.TrimEnd
             mCli = mDllStatus.TrimEnd
             mDoc = mFeSer + mFac + " " + mFec + " " + mCli
@@ -694,8 +694,6 @@ Partial Public Class Facturacion
             ' The docs are copied only when Valida_Nota reports the ticket as no longer open.
             If Not Valida_Nota() Then
                 Copiar_Docs()
-                If Not mbolErrCop Then
-                End If
             End If
         Else
             If Mid(mVecRfc, 35, 1) <> "1" Then
