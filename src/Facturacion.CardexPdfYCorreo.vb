@@ -282,12 +282,12 @@ Partial Public Class Facturacion
 #Region "Asigna_QRCode a vista"
     Private Sub Asignar_QRcode_a_vista()
 
-        Dim imgtext As DataRow
+        Dim filaFac As DataRow
         Dim fs As FileStream = Nothing
         Dim br As BinaryReader = Nothing
 
         For intI = 0 To modVars.davFactura.Count - 1
-            imgtext = dasFactura.Tables("tabFac").Rows(intI)
+            filaFac = dasFactura.Tables("tabFac").Rows(intI)
             Try
                 ' The image is only read, so it is opened for reading.
                 If File.Exists(mPathDocs & "\" & mFacAnt & ".jpg") Then
@@ -297,7 +297,7 @@ Partial Public Class Facturacion
                 End If
                 br = New BinaryReader(fs)
                 Dim bs() As Byte = br.ReadBytes(Convert.ToInt32(fs.Length))
-                imgtext("aJpg") = bs
+                filaFac("aJpg") = bs
             Catch ex As Exception
             Finally
                 ' Nothing when the image could not be opened.

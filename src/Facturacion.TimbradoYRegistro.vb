@@ -21,9 +21,9 @@ Partial Public Class Facturacion
         validSchema = True
 
         'Valida esquema
-        Dim ddel As New System.Xml.Schema.ValidationEventHandler(AddressOf ValidationEventHandler)
+        Dim manejadorValidacion As New System.Xml.Schema.ValidationEventHandler(AddressOf ValidationEventHandler)
         CFDICompleto.Schemas.Add("http://www.sat.gob.mx/cfd/3", esquemaCFDv3)
-        CFDICompleto.Validate(ddel)
+        CFDICompleto.Validate(manejadorValidacion)
 
         If validSchema = False Then Return False
 

@@ -83,17 +83,17 @@ Module Program
         contexto.Response.Close()
     End Sub
 
-    Private Function E(ByVal nombre As String, ByVal valor As String) As String
+    Private Function Elemento(ByVal nombre As String, ByVal valor As String) As String
         Return "<ax:" & nombre & ">" & System.Security.SecurityElement.Escape(valor) & "</ax:" & nombre & ">"
     End Function
 
     ' The CFDICertificacion for one request: account, document and seal checked, then stamped.
     Private Function Timbrar(ByVal usuarioPeticion As String, ByVal clavePeticion As String, ByVal cfdi64 As String, ByVal zip As String) As String
         If usuarioPeticion <> Usuario OrElse clavePeticion <> Clave Then
-            Return E("mensaje", "Usuario o contraseña inválidos") & E("status", "401")
+            Return Elemento("mensaje", "Usuario o contraseña inválidos") & Elemento("status", "401")
         End If
-        Dim fallo = Function(status As String, mensaje As String) E("mensaje", "Error en el timbrado") &
-            "<ax:resultados>" & E("mensaje", mensaje) & E("status", status) & "</ax:resultados>" & E("status", "200")
+        Dim fallo = Function(status As String, mensaje As String) Elemento("mensaje", "Error en el timbrado") &
+            "<ax:resultados>" & Elemento("mensaje", mensaje) & Elemento("status", status) & "</ax:resultados>" & Elemento("status", "200")
         If zip = "true" Then Return fallo("303", "El servicio de pruebas no recibe documentos comprimidos")
         Dim doc As New XmlDocument With {.PreserveWhitespace = True}
         Try
@@ -147,18 +147,18 @@ Module Program
             imagen.Save(png, System.Drawing.Imaging.ImageFormat.Png)
         End Using
 
-        Return E("mensaje", "Proceso de timbrado exitoso") & "<ax:resultados>" &
-            E("cadenaOriginal", cadenaTimbre) &
-            E("certificadoSAT", Convert.ToBase64String(CertificadoPac.Export(X509ContentType.Cert))) &
-            E("cfdiTimbrado", Convert.ToBase64String(salida.ToArray())) &
-            E("fechaTimbrado", fecha) &
-            E("mensaje", "Comprobante timbrado satisfactoriamente") &
-            E("qrCode", Convert.ToBase64String(png.ToArray())) &
-            E("selloSAT", selloSat) &
-            E("status", "200") &
-            E("uuid", uuid) &
-            E("versionTFD", "1.1") &
-            "</ax:resultados>" & E("status", "200")
+        Return Elemento("mensaje", "Proceso de timbrado exitoso") & "<ax:resultados>" &
+            Elemento("cadenaOriginal", cadenaTimbre) &
+            Elemento("certificadoSAT", Convert.ToBase64String(CertificadoPac.Export(X509ContentType.Cert))) &
+            Elemento("cfdiTimbrado", Convert.ToBase64String(salida.ToArray())) &
+            Elemento("fechaTimbrado", fecha) &
+            Elemento("mensaje", "Comprobante timbrado satisfactoriamente") &
+            Elemento("qrCode", Convert.ToBase64String(png.ToArray())) &
+            Elemento("selloSAT", selloSat) &
+            Elemento("status", "200") &
+            Elemento("uuid", uuid) &
+            Elemento("versionTFD", "1.1") &
+            "</ax:resultados>" & Elemento("status", "200")
     End Function
 
 End Module
