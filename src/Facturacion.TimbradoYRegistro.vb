@@ -443,7 +443,7 @@ Partial Public Class Facturacion
             If Len(intFolio) > modintDigFac Then modintDigFac = 8
             strFolio = StrDup(modintDigFac - Len(intFolio.ToString), "0") + intFolio.ToString
 
-            mFeFol = CInt(strFolio).ToString.Trim
+            mFeFol = CInt(strFolio)
             mFac = strFolio
             mDoc = mFeSer & mFac & " " & mFec & " " & mCli
 
