@@ -25,7 +25,7 @@ Partial Public Class Facturacion
     ''' and claRedondeo must already be created, and intFolio set, before the call.
     ''' </summary>
     Public Sub CreaCFDI33_XMLWriter()
-        ' modVars.mMoneda is MXN, the currency the Moneda attribute below carries with either flag.
+        ' modVars.mMoneda is MXN, the currency the Moneda attribute below carries.
         modVars.mMoneda = "MXN"
         modVars.mTipCam = "1"
         modVars.mTipoDeComprobante = "I"
